@@ -1,6 +1,7 @@
-/* Shared declarations of the vmsDynLoad stand-in. */
+/* Shared declarations of the vmsDynLoad stand-in, used by the other stand-ins too. */
 #ifndef VMSDYNLOAD_H
 #define VMSDYNLOAD_H
+#include <stdio.h>
 
 /* modForDLL's dllArgument: the function to call and the length of each argument list. */
 typedef struct {
@@ -13,4 +14,18 @@ typedef struct {
 
 typedef int (*dllFunction)(dllArgument *, short *, double *, int *, char *, char *, char *,
                            char *, char *, char *, int, int, int);
+
+/* A data sheet in memory: every cell kept as its text. Column types: 1 whole number,
+   2 real number, 3 text. */
+typedef struct {
+    char *version;
+    int nCol, nRow;
+    short *types;
+    char **titles;
+    char ***rows;
+} dataSheet;
+
+dataSheet *readSheet(const char *file, int isCsv);
+void freeSheet(dataSheet *s);
+int writeText(dataSheet *s, const char *file, const char *format);
 #endif

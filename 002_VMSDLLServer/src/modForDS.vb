@@ -436,7 +436,7 @@ Module modForDs
             Dim version1 As String
             version1 = StrDup(1024, Chr(0))
             getDataSheetVersion(binFileName, ds, version1)
-            call_getDataSheetVersion = version1
+            call_getDataSheetVersion = Left(version1, InStr(version1, Chr(0)) - 1)
             ChDrive(curDirName)
             ChDir(curDirName)
         Catch ex As Exception
@@ -1051,7 +1051,7 @@ Module modForDs
         End Try
     End Sub
 
-    Function call_grp_getCol2Ddata(ByVal ds As Integer, ByVal xcol As Integer, ByVal ycol As Integer, ByVal zcol As Integer, ByVal nx As Integer, ByVal ny As Integer, ByVal data() As Double) As Integer
+    Function call_grp_getCol2Ddata(ByVal ds As Integer, ByVal xcol As Integer, ByVal ycol As Integer, ByVal zcol As Integer, ByVal nx As Integer, ByVal ny As Integer, ByRef data() As Double) As Integer
         'int get_col_2ddata(int ds,int xcol,int ycol,int zcol,int n1,int n2,double *data);
         Dim ret As Integer
         Dim curDirName As String
