@@ -31,7 +31,7 @@ int vmsDynLoadDll(dllArgument *lps, short *intArgs, double *dblArgs, int *lngArg
                stopFileName, sysOptionFilePath, hwndMsg, hwndCtl, memorySize);
 }
 
-static char *readLine(FILE *fp)
+char *readLine(FILE *fp)
 {
     char *line = NULL;
     size_t n = 0;
@@ -43,16 +43,16 @@ static char *readLine(FILE *fp)
     return line;
 }
 
-/* Splits line in place at commas into at least want fields (missing ones empty). */
-static char **split(char *line, int want, int *count)
+/* Splits line in place at sep into at least want fields (missing ones empty). */
+char **split(char *line, char sep, int want, int *count)
 {
     int n = 1, i;
     char *p, **f;
-    for (p = line; *p; p++) n += *p == ',';
+    for (p = line; *p; p++) n += *p == sep;
     f = malloc(sizeof(char *) * (n > want ? n : want));
     for (i = 0, p = line; i < n; i++) {
         f[i] = p;
-        p += strcspn(p, ",");
+        p = strchr(p, sep) ? strchr(p, sep) : p + strlen(p);
         if (*p) *p++ = 0;
     }
     for (; i < want; i++) f[i] = "";
@@ -94,11 +94,11 @@ dataSheet *readSheet(const char *file, int isCsv)
         freeSheet(s);
         return NULL;
     }
-    s->titles = split(line, 0, &s->nCol);
+    s->titles = split(line, ',', 0, &s->nCol);
     s->types = malloc(sizeof(short) * s->nCol);
     for (c = 0; c < s->nCol; c++) s->types[c] = 3;
     if (!isCsv && (line = readLine(fp)) != NULL) {
-        f = split(line, s->nCol, &n);
+        f = split(line, ',', s->nCol, &n);
         for (c = 0; c < s->nCol; c++) s->types[c] = (short)atoi(f[c]);
         free(f);
         free(line);
@@ -109,7 +109,7 @@ dataSheet *readSheet(const char *file, int isCsv)
             continue;
         }
         s->rows = realloc(s->rows, sizeof(char **) * (s->nRow + 1));
-        s->rows[s->nRow++] = split(line, s->nCol, &n);
+        s->rows[s->nRow++] = split(line, ',', s->nCol, &n);
     }
     fclose(fp);
     return s;
@@ -474,7 +474,7 @@ int copyCsvToVdt(char *csvFile, char *atr, char *vdtFile)
     if (s == NULL) return -1;
     if (atr != NULL && *atr) {
         copy = strdup(atr);
-        f = split(copy, s->nCol, &n);
+        f = split(copy, ',', s->nCol, &n);
         for (c = 0; c < s->nCol; c++) s->types[c] = (short)atoi(f[c]);
         free(f);
         free(copy);
@@ -498,7 +498,7 @@ int rowSelection(char *binFileName, int ds, int nRow, char *sel, char *resultFil
     dataSheet *s = use(binFileName, ds);
     char *copy = strdup(sel), **f, *keep;
     int r, n, ret = -1;
-    f = split(copy, nRow, &n);
+    f = split(copy, ',', nRow, &n);
     if (s != NULL) {
         keep = calloc(s->nRow + 1, 1);
         for (r = 0; r < s->nRow && r < nRow; r++) keep[r] = atoi(f[r]) == 1;

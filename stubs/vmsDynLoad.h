@@ -25,7 +25,10 @@ typedef struct {
     char ***rows;
 } dataSheet;
 
+char *readLine(FILE *fp);
+char **split(char *line, char sep, int want, int *count);
 dataSheet *readSheet(const char *file, int isCsv);
+int copyCsvToVdt(char *csvFile, char *atr, char *vdtFile);
 void freeSheet(dataSheet *s);
 int writeText(dataSheet *s, const char *file, const char *format);
 #endif
