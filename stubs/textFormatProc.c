@@ -101,11 +101,8 @@ int teisei(char *org_text_file, char *result_file, char *teisei_file)
             if (c >= 0 && c < nf) {
                 f[c] = value;
                 free(lines[r]);
-                lines[r] = calloc(1, strlen(copy) + strlen(value) + nf + 1);
-                for (i = 0; i < nf; i++) {
-                    if (i) strcat(lines[r], ",");
-                    strcat(lines[r], f[i]);
-                }
+                lines[r] = malloc(strlen(copy) + strlen(value) + nf + 1);
+                joinInto(lines[r], f, nf);
             }
             free(f);
             free(copy);

@@ -47,12 +47,12 @@ char *readLine(FILE *fp)
 char **split(char *line, char sep, int want, int *count)
 {
     int n = 1, i;
-    char *p, **f;
+    char *p, **f, seps[2] = {sep, 0};
     for (p = line; *p; p++) n += *p == sep;
     f = malloc(sizeof(char *) * (n > want ? n : want));
     for (i = 0, p = line; i < n; i++) {
         f[i] = p;
-        p = strchr(p, sep) ? strchr(p, sep) : p + strlen(p);
+        p += strcspn(p, seps);
         if (*p) *p++ = 0;
     }
     for (; i < want; i++) f[i] = "";
@@ -178,7 +178,7 @@ static void formatCell(char *out, size_t size, dataSheet *s, int row, int col, c
         snprintf(out, size, format, atof(cell(s, row, col)));
 }
 
-static void joinInto(char *out, char **fields, int n)
+void joinInto(char *out, char **fields, int n)
 {
     int i;
     *out = 0;
@@ -188,23 +188,28 @@ static void joinInto(char *out, char **fields, int n)
     }
 }
 
+static void printFields(FILE *fp, char **fields, int n)
+{
+    int i;
+    for (i = 0; i < n; i++) fprintf(fp, i ? ",%s" : "%s", fields[i]);
+    fprintf(fp, "\n");
+}
+
 /* With prefix, a first whole-number column "iter" holding prefix is added. */
 static void writeHeader(FILE *fp, dataSheet *s, const char *prefix)
 {
     int c;
     fprintf(fp, "%s\n%s", s->version, prefix ? "iter," : "");
-    for (c = 0; c < s->nCol; c++) fprintf(fp, c ? ",%s" : "%s", s->titles[c]);
-    fprintf(fp, "\n%s", prefix ? "1," : "");
+    printFields(fp, s->titles, s->nCol);
+    fprintf(fp, "%s", prefix ? "1," : "");
     for (c = 0; c < s->nCol; c++) fprintf(fp, c ? ",%d" : "%d", s->types[c]);
     fprintf(fp, "\n");
 }
 
 static void writeRow(FILE *fp, dataSheet *s, int row, const char *prefix)
 {
-    int c;
     if (prefix) fprintf(fp, "%s,", prefix);
-    for (c = 0; c < s->nCol; c++) fprintf(fp, c ? ",%s" : "%s", cell(s, row, c));
-    fprintf(fp, "\n");
+    printFields(fp, s->rows[row], s->nCol);
 }
 
 /* Writes the rows whose keep flag is set (all where keep is NULL) as a .vdt; 0 on success. */
@@ -227,8 +232,7 @@ int writeText(dataSheet *s, const char *file, const char *format)
     char buf[1024];
     int r, c;
     if (s == NULL || (fp = fopen(file, "w")) == NULL) return -1;
-    for (c = 0; c < s->nCol; c++) fprintf(fp, c ? ",%s" : "%s", s->titles[c]);
-    fprintf(fp, "\n");
+    printFields(fp, s->titles, s->nCol);
     for (r = 0; r < s->nRow; r++) {
         for (c = 0; c < s->nCol; c++) {
             formatCell(buf, sizeof buf, s, r, c, format);

@@ -27,6 +27,7 @@ typedef struct {
 
 char *readLine(FILE *fp);
 char **split(char *line, char sep, int want, int *count);
+void joinInto(char *out, char **fields, int n);
 dataSheet *readSheet(const char *file, int isCsv);
 int copyCsvToVdt(char *csvFile, char *atr, char *vdtFile);
 void freeSheet(dataSheet *s);
