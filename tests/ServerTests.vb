@@ -40,7 +40,7 @@ Public Class ServerTests
     <Fact>
     Public Sub SendMessageReachesTheClientControl()
         Dim output As String = RunMono("VMSDLLServer.exe", "11 22", Request("SendMessage", "sampleCalc", "libsampleCalc.so", "1,2,3", "0.5,1.5", "10,20", "x", "y", "status.txt", "res1.txt", "stop.txt", "64") & vbLf)
-        Assert.Equal("WM_SETTEXT 22" & vbLf & "Return" & vbCrLf & "7" & vbCrLf & "1,3,6,0" & vbCrLf & "0.5,2,0" & vbCrLf & "10,30,0" & vbLf, output)
+        Assert.Equal("WM_SETTEXT 22" & vbLf & "Return" & vbCrLf & "7" & vbCrLf & "1,3,6" & vbCrLf & "0.5,2" & vbCrLf & "10,30" & vbLf, output)
         Assert.Equal({"x", "y", "6", "2", "30"}, File.ReadAllLines(F("res1.txt")))
     End Sub
 
@@ -48,7 +48,7 @@ Public Class ServerTests
     Public Sub SendMessageDirectedWritesTheFile()
         Dim aStr() As String = {"SendMessageDirected", F("directed.txt"), "sampleCalc", "libsampleCalc.so", "4,5", "2.5", "7", "a", "b", "s.txt", F("res2.txt"), "stop.txt", "64"}
         Assert.Equal(4, callVCPP(0, aStr))
-        Assert.Equal("Return" & vbCrLf & "4" & vbCrLf & "4,9,0" & vbCrLf & "2.5,0" & vbCrLf & "7,0", File.ReadAllText(F("directed.txt")))
+        Assert.Equal("Return" & vbCrLf & "4" & vbCrLf & "4,9" & vbCrLf & "2.5" & vbCrLf & "7", File.ReadAllText(F("directed.txt")))
     End Sub
 
     <Fact>

@@ -75,7 +75,7 @@ ByVal memorySize As Integer) As Integer
         dllCall.nInt = UBound(strIntArgs) + 1
         dllCall.nlng = UBound(strLngArgs) + 1
         Dim lngArgs() As Integer, intArgs() As Short, dblArgs() As Double
-        ReDim intArgs(dllCall.nInt), lngArgs(dllCall.nlng), dblArgs(dllCall.nDbl)
+        ReDim intArgs(dllCall.nInt - 1), lngArgs(dllCall.nlng - 1), dblArgs(dllCall.nDbl - 1)
         For i = 0 To (dllCall.nInt - 1)
             intArgs(i) = CInt(strIntArgs(i))
         Next i
@@ -117,6 +117,7 @@ ByVal memorySize As Integer) As Integer
         If Trim(directedFileName) = "" Then
             Try
                 status = monitor.sendMessageToClient(clientCtlHwnd, sResult)
+                If status <> 0 Then msgboxShow("VMSDLLServer sendMessage failed, status=" & status)
             Catch ex As Exception
                 msgboxShow("VMSDLLServer sendMessage failed, error=" & ex.Message)
             End Try

@@ -476,6 +476,8 @@ Module modForDs
             nCol = call_getDataSheetNumCols(binFileName, ds)
             If nCol <= 0 Then
                 call_getDataSheetInfos = 0
+                ChDrive(curDirName)
+                ChDir(curDirName)
                 Exit Function
             End If
 
@@ -599,6 +601,8 @@ Module modForDs
             ret = call_getDataSheetInfos(binFileName, ds, colTypes, nRow, nCol, titles)
             If ret <= 0 Then
                 call_getColLong = 0
+                ChDrive(curDirName)
+                ChDir(curDirName)
                 Exit Function
             End If
 
@@ -606,9 +610,13 @@ Module modForDs
             ret = getColLong(binFileName, ds, col, colLong)
             If ret <= 0 Then
                 call_getColLong = 0
+                ChDrive(curDirName)
+                ChDir(curDirName)
                 Exit Function
             End If
 
+            ChDrive(curDirName)
+            ChDir(curDirName)
             call_getColLong = nRow
         Catch ex As Exception
             msgboxShow("VMSDLLServer:call_getColLong(" & ex.Message & ")")
@@ -633,6 +641,8 @@ Module modForDs
             ret = call_getDataSheetInfos(binFileName, ds, colTypes, nRow, nCol, titles)
             If ret <= 0 Then
                 call_getColDouble = 0
+                ChDrive(curDirName)
+                ChDir(curDirName)
                 Exit Function
             End If
 
@@ -640,9 +650,13 @@ Module modForDs
             ret = getColDouble(binFileName, ds, col, colDouble)
             If ret <= 0 Then
                 call_getColDouble = 0
+                ChDrive(curDirName)
+                ChDir(curDirName)
                 Exit Function
             End If
 
+            ChDrive(curDirName)
+            ChDir(curDirName)
             call_getColDouble = nRow
         Catch ex As Exception
             msgboxShow("VMSDLLServer:call_getColDouble(" & ex.Message & ")")
