@@ -100,8 +100,7 @@ int teisei(char *org_text_file, char *result_file, char *teisei_file)
             f = split(copy, ',', 0, &nf);
             if (c >= 0 && c < nf) {
                 f[c] = value;
-                free(lines[r]);
-                lines[r] = malloc(strlen(copy) + strlen(value) + nf + 1);
+                lines[r] = realloc(lines[r], strlen(lines[r]) + strlen(value) + 1);
                 joinInto(lines[r], f, nf);
             }
             free(f);
