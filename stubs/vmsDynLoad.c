@@ -76,13 +76,22 @@ void freeSheet(dataSheet *s)
     free(s);
 }
 
+/* Sets the column types from codes, type codes separated by commas (splits codes in place). */
+static void setTypes(dataSheet *s, char *codes)
+{
+    int c, n;
+    char **f = split(codes, ',', s->nCol, &n);
+    for (c = 0; c < s->nCol; c++) s->types[c] = (short)atoi(f[c]);
+    free(f);
+}
+
 /* Reads a .vdt, or with isCsv a text file of a title line and rows (all columns text). */
 dataSheet *readSheet(const char *file, int isCsv)
 {
     struct stat st;
     FILE *fp;
     dataSheet *s;
-    char *line, **f;
+    char *line;
     int c, n;
     if (stat(file, &st) != 0 || (maxWorkMemory > 0 && st.st_size > maxWorkMemory * 1048576L)) return NULL;
     if ((fp = fopen(file, "r")) == NULL) return NULL;
@@ -98,9 +107,7 @@ dataSheet *readSheet(const char *file, int isCsv)
     s->types = malloc(sizeof(short) * s->nCol);
     for (c = 0; c < s->nCol; c++) s->types[c] = 3;
     if (!isCsv && (line = readLine(fp)) != NULL) {
-        f = split(line, ',', s->nCol, &n);
-        for (c = 0; c < s->nCol; c++) s->types[c] = (short)atoi(f[c]);
-        free(f);
+        setTypes(s, line);
         free(line);
     }
     while ((line = readLine(fp)) != NULL) {
@@ -473,14 +480,12 @@ static int isNumber(const char *text, int whole)
 int copyCsvToVdt(char *csvFile, char *atr, char *vdtFile)
 {
     dataSheet *s = readSheet(csvFile, 1);
-    char *copy, **f;
-    int c, r, n, ret;
+    char *copy;
+    int c, r, ret;
     if (s == NULL) return -1;
     if (atr != NULL && *atr) {
         copy = strdup(atr);
-        f = split(copy, ',', s->nCol, &n);
-        for (c = 0; c < s->nCol; c++) s->types[c] = (short)atoi(f[c]);
-        free(f);
+        setTypes(s, copy);
         free(copy);
     } else {
         for (c = 0; c < s->nCol; c++) {
