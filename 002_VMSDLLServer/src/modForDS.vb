@@ -68,18 +68,13 @@ Module modForDs
     Function callVCPPDs(ByVal hwnd As Long, ByVal aStr() As String) As Long
         Dim fileName As String
         Dim dlgRst As Boolean
-        Dim str1 As String
         Dim coll As Collection
         Dim ret As Long, i As Long, ret2 As Short
         Dim ii As Long, maxItemsNum As Long
         Dim dVar As Double, dVar2 As Double, dVar3 As Double
-        Dim lVaur1 As Long, lVar2 As Long
         Dim dVar0 As Double
         Dim iVar2 As Long
         Dim cVar1 As Integer
-        Dim colNums As Integer
-        Dim lVar3 As Long
-        Dim ubnd As Integer
         Dim Stemp As String
         Dim colTypes(1) As Short
         Dim colNames(1) As String
@@ -91,7 +86,6 @@ Module modForDs
         Dim doubleArray2(1) As Double
         Dim strArray2(1) As String
         Dim version1 As String
-        Dim titles() As String
 
         version1 = ""
 
@@ -118,7 +112,7 @@ Module modForDs
                 coll.Add(CStr(ret))
             ElseIf aStr(2) = "call_getDataSheetVersion" Then
                 version1 = call_getDataSheetVersion(aStr(3), CLng(aStr(4)))
-                coll.Add(CStr(version1))
+                coll.Add(version1)
             ElseIf aStr(2) = "call_getDataSheetNumCols" Then
                 ret = call_getDataSheetNumCols(aStr(3), CLng(aStr(4)))
                 coll.Add(CStr(ret))
@@ -143,7 +137,7 @@ Module modForDs
                 coll.Add(CStr(ret))
                 If ret > 0 Then
                     For i = 0 To ret - 1
-                        coll.Add(CStr(strArray(i)))
+                        coll.Add(strArray(i))
                     Next
                     For i = 0 To ret - 1
                         coll.Add(CStr(intArray(i)))
@@ -154,7 +148,7 @@ Module modForDs
                 coll.Add(CStr(ret))
                 If ret > 0 Then
                     For i = 0 To ret - 1
-                        coll.Add(CStr(strArray(i)))
+                        coll.Add(strArray(i))
                     Next
                 End If
             ElseIf aStr(2) = "call_getColLong" Then
@@ -468,7 +462,6 @@ Module modForDs
             Dim maxTitleLen As Integer
             Dim tempStrings As String
             Dim tempIntArray() As Integer
-            Dim i As Integer
 
             curDirName = CurDir()
             ChDrive(systemCmd)
