@@ -67,15 +67,15 @@ Module modForDs
 
     Function callVCPPDs(ByVal hwnd As Long, ByVal aStr() As String) As Long
         Dim fileName As String
-        Dim dlgRst As Boolean
+        Dim succeeded As Boolean
         Dim coll As Collection
-        Dim ret As Long, i As Long, ret2 As Short
-        Dim ii As Long, maxItemsNum As Long
-        Dim dVar As Double, dVar2 As Double, dVar3 As Double
-        Dim dVar0 As Double
-        Dim iVar2 As Long
-        Dim cVar1 As Integer
-        Dim Stemp As String
+        Dim ret As Long, i As Long, ff As Short
+        Dim nRow As Long, nCol As Long
+        Dim maxValue As Double, minValue As Double, meanValue As Double
+        Dim doubleValue As Double
+        Dim longValue As Long
+        Dim cellType As Integer
+        Dim stringValue As String
         Dim colTypes(1) As Short
         Dim colNames(1) As String
         Dim strArray(1) As String
@@ -117,15 +117,15 @@ Module modForDs
                 ret = call_getDataSheetNumCols(aStr(3), CLng(aStr(4)))
                 coll.Add(CStr(ret))
             ElseIf aStr(2) = "call_getDataSheetInfos" Then
-                ret = call_getDataSheetInfos(aStr(3), CLng(aStr(4)), colTypes, ii, maxItemsNum, colNames)
+                ret = call_getDataSheetInfos(aStr(3), CLng(aStr(4)), colTypes, nRow, nCol, colNames)
                 coll.Add(CStr(ret))
-                coll.Add(CStr(ii))
-                coll.Add(CStr(maxItemsNum))
+                coll.Add(CStr(nRow))
+                coll.Add(CStr(nCol))
                 If ret > 0 Then
-                    For i = 0 To maxItemsNum - 1
+                    For i = 0 To nCol - 1
                         coll.Add(CStr(colTypes(i)))
                     Next
-                    For i = 0 To maxItemsNum - 1
+                    For i = 0 To nCol - 1
                         coll.Add(colNames(i))
                     Next
                 End If
@@ -185,16 +185,16 @@ Module modForDs
                     Next
                 End If
             ElseIf aStr(2) = "call_getOneCell" Then
-                ret = call_getOneCell(aStr(3), CLng(aStr(4)), CLng(aStr(5)), CLng(aStr(6)), cVar1, iVar2, dVar0, Stemp)
+                ret = call_getOneCell(aStr(3), CLng(aStr(4)), CLng(aStr(5)), CLng(aStr(6)), cellType, longValue, doubleValue, stringValue)
                 coll.Add(CStr(ret))
-                coll.Add(CStr(cVar1))
-                coll.Add(CStr(dVar0))
-                coll.Add(CStr(iVar2))
-                coll.Add(Stemp)
+                coll.Add(CStr(cellType))
+                coll.Add(CStr(doubleValue))
+                coll.Add(CStr(longValue))
+                coll.Add(stringValue)
             ElseIf aStr(2) = "call_getOneCellDv" Then
-                ret = call_getOneCellDv(CLng(aStr(3)), CLng(aStr(4)), CLng(aStr(5)), Stemp, aStr(6))
+                ret = call_getOneCellDv(CLng(aStr(3)), CLng(aStr(4)), CLng(aStr(5)), stringValue, aStr(6))
                 coll.Add(CStr(ret))
-                coll.Add(Stemp)
+                coll.Add(stringValue)
             ElseIf aStr(2) = "call_write_to_binary_file" Then
                 ret = call_write_to_binary_file(CLng(aStr(3)), aStr(4))
                 coll.Add(CStr(ret))
@@ -211,22 +211,22 @@ Module modForDs
                 ret = call_delete_ds(CLng(aStr(3)))
                 coll.Add(CStr(ret))
             ElseIf aStr(2) = "call_ds_get_bound_of_a_col" Then
-                ret = call_ds_get_bound_of_a_col(CLng(aStr(3)), CLng(aStr(4)), dVar, dVar2)
+                ret = call_ds_get_bound_of_a_col(CLng(aStr(3)), CLng(aStr(4)), maxValue, minValue)
                 coll.Add(CStr(ret))
-                coll.Add(CStr(dVar))
-                coll.Add(CStr(dVar2))
+                coll.Add(CStr(maxValue))
+                coll.Add(CStr(minValue))
             ElseIf aStr(2) = "call_ds_get_bound_of_a_col_and_mean" Then
-                ret = call_ds_get_bound_of_a_col_and_mean(CLng(aStr(3)), CLng(aStr(4)), dVar, dVar2, dVar3)
+                ret = call_ds_get_bound_of_a_col_and_mean(CLng(aStr(3)), CLng(aStr(4)), maxValue, minValue, meanValue)
                 coll.Add(CStr(ret))
-                coll.Add(CStr(dVar))
-                coll.Add(CStr(dVar2))
-                coll.Add(CStr(dVar3))
+                coll.Add(CStr(maxValue))
+                coll.Add(CStr(minValue))
+                coll.Add(CStr(meanValue))
             ElseIf aStr(2) = "call_copy_csv_to_vdt" Then
-                dlgRst = call_copy_csv_to_vdt(aStr(3), aStr(4), aStr(5))
-                coll.Add(CStr(dlgRst))
+                succeeded = call_copy_csv_to_vdt(aStr(3), aStr(4), aStr(5))
+                coll.Add(CStr(succeeded))
             ElseIf aStr(2) = "call_rowSelection" Then
-                dlgRst = call_rowSelection(aStr(3), CLng(aStr(4)), CLng(aStr(5)), aStr(6), aStr(7))
-                coll.Add(CStr(dlgRst))
+                succeeded = call_rowSelection(aStr(3), CLng(aStr(4)), CLng(aStr(5)), aStr(6), aStr(7))
+                coll.Add(CStr(succeeded))
             ElseIf aStr(2) = "callMatLabImportCmd" Then
                 callMatLabImportCmd(aStr(3), aStr(4), aStr(5))
                 coll.Add("Ok")
@@ -278,12 +278,12 @@ Module modForDs
             End If
 
 
-            ret2 = FreeFile()
-            FileOpen(ret2, fileName, OpenMode.Output)
+            ff = FreeFile()
+            FileOpen(ff, fileName, OpenMode.Output)
             For i = 1 To coll.Count
-                PrintLine(ret2, coll.Item(i))
+                PrintLine(ff, coll.Item(i))
             Next i
-            FileClose(ret2)
+            FileClose(ff)
         Catch ex As Exception
             msgboxShow("VMSDLLServer:callVCPPDs((" & CStr(hwnd) & "," & aStr(2) & ")=" & ex.Message)
             End
@@ -692,23 +692,23 @@ Module modForDs
     Function call_getOneCell(ByVal binFileName As String, ByVal ds As Integer, ByVal row As Integer, ByVal col As Integer, ByRef cellType As Short, ByRef lData As Integer, ByRef dData As Double, ByRef sData As String) As Integer
         'int getOneCell(char *,unsigned long,int,int,short *,int *,double *,char *);
         Dim curDirName As String
-        Dim lDateTest() As Integer
-        Dim dDateTest() As Double
+        Dim lDataArray() As Integer
+        Dim dDataArray() As Double
 
         Try
             curDirName = CurDir()
             ChDrive(systemCmd)
             ChDir(systemCmd)
-            ReDim lDateTest(1), dDateTest(1)
-            Dim cTypeTest(1) As Short
-            lDateTest(0) = 0
-            dDateTest(0) = 0
+            ReDim lDataArray(1), dDataArray(1)
+            Dim cTypeArray(1) As Short
+            lDataArray(0) = 0
+            dDataArray(0) = 0
             sData = StrDup(1024, Chr(0))
-            call_getOneCell = getOneCell(binFileName, ds, row, col, cTypeTest, lDateTest, dDateTest, sData)
+            call_getOneCell = getOneCell(binFileName, ds, row, col, cTypeArray, lDataArray, dDataArray, sData)
             If call_getOneCell > 0 Then
-                dData = dDateTest(0)
-                lData = lDateTest(0)
-                cellType = cTypeTest(0)
+                dData = dDataArray(0)
+                lData = lDataArray(0)
+                cellType = cTypeArray(0)
                 sData = Left(sData, InStr(sData, Chr(0)) - 1)
             End If
             ChDrive(curDirName)
@@ -888,16 +888,16 @@ Module modForDs
     Function call_copy_csv_to_vdt(ByVal csvFile As String, ByVal atr As String, ByVal vdtFile As String) As Boolean
         'int copyCsvToVdt(char *,char *,char *);
         Dim curDirName As String
-        Dim dlgRst As Integer
+        Dim ret As Integer
 
         Try
 
             curDirName = CurDir()
             ChDrive(systemCmd)
             ChDir(systemCmd)
-            dlgRst = copyCsvToVdt(csvFile, atr, vdtFile)
+            ret = copyCsvToVdt(csvFile, atr, vdtFile)
 
-            call_copy_csv_to_vdt = dlgRst = 0
+            call_copy_csv_to_vdt = ret = 0
 
             ChDrive(curDirName)
             ChDir(curDirName)
@@ -910,16 +910,16 @@ Module modForDs
     Function call_rowSelection(ByVal binFileName As String, ByVal ds As Integer, ByVal nRow As Integer, ByVal sel As String, ByRef resultFile As String) As Boolean
         'int rowSelection(char *,unsigned long,int,char *,char *);	
         Dim curDirName As String
-        Dim dlgRst As Integer
+        Dim ret As Integer
 
         Try
 
             curDirName = CurDir()
             ChDrive(systemCmd)
             ChDir(systemCmd)
-            dlgRst = rowSelection(binFileName, ds, nRow, sel, resultFile)
+            ret = rowSelection(binFileName, ds, nRow, sel, resultFile)
 
-            call_rowSelection = dlgRst = 0
+            call_rowSelection = ret = 0
 
             ChDrive(curDirName)
             ChDir(curDirName)
