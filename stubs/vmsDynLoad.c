@@ -1,4 +1,4 @@
-/* Stand-in for vmsDynLoad.dll (VmsDynLoad.dll): loads a computation module and calls one of its
+/* Stand-in for vmsDynLoad.dll: loads a computation module and calls one of its
    functions, and serves data sheets.
    A data sheet file (.vdt) is this stand-in's own text format: a version line, a title line, a line
    of column type codes (1 whole number, 2 real number, 3 text), then one line a row; values are

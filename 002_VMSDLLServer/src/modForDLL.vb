@@ -16,7 +16,7 @@ Module modForDLL
         Dim nDbl As Short 'Integer 注意！
         Dim nlng As Short
     End Structure
-    Private Declare Function vmsDynLoadDll Lib "VmsDynLoad.dll" _
+    Private Declare Function vmsDynLoadDll Lib "vmsDynLoad.dll" _
 (ByRef lps As dllArgument, ByVal intArgs() As Short, _
 ByVal dblArgs() As Double, ByVal lngArgs() As Integer, _
 ByVal strArg1 As String, ByVal strArg2 As String, _
